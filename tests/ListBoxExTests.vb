@@ -1,0 +1,21 @@
+Public Class ListBoxExTests
+    ' 120 is not a whole number of 16 pixel rows plus the border, so the list snaps its height
+    ' when its window is made; 100 already fits, and nothing resizes or moves it.
+    <Theory>
+    <InlineData(120)>
+    Public Sub UnselectedRowsShowTheParentsBackgroundAndTheSelectedRowSelColor(height As Integer)
+        Using form As New Form With {.BackColor = Color.Lime}
+            Dim list As New ListBoxEx With {.Location = New Point(10, 10), .Size = New Size(150, height), .SelColor = Color.Blue}
+            list.Items.AddRange(New Object() {"one", "two", "three", "four"})
+            form.Controls.Add(list)
+            form.Show()
+            list.SelectedIndex = 1
+            Application.DoEvents()
+            Using shot As New Bitmap(list.Width, list.Height)
+                list.DrawToBitmap(shot, New Rectangle(Point.Empty, shot.Size))
+                Assert.Equal(Color.Lime.ToArgb, shot.GetPixel(130, 8).ToArgb)
+                Assert.Equal(Color.Blue.ToArgb, shot.GetPixel(130, 24).ToArgb)
+            End Using
+        End Using
+    End Sub
+End Class
