@@ -105,6 +105,11 @@ Public Class ListBoxEx
         End If
     End Sub 'OnMove
 
+    Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
+        MyBase.OnHandleCreated(e)
+        If Parent Is Nothing = False Then Me.GetBackground()
+    End Sub 'OnHandleCreated
+
     Protected Overrides Sub OnBackgroundImageChanged(ByVal e As EventArgs)
         MyBase.OnBackgroundImageChanged(e)
         Me.Refresh()

@@ -3,6 +3,7 @@ Public Class ListBoxExTests
     ' when its window is made; 100 already fits, and nothing resizes or moves it.
     <Theory>
     <InlineData(120)>
+    <InlineData(100)>
     Public Sub UnselectedRowsShowTheParentsBackgroundAndTheSelectedRowSelColor(height As Integer)
         Using form As New Form With {.BackColor = Color.Lime}
             Dim list As New ListBoxEx With {.Location = New Point(10, 10), .Size = New Size(150, height), .SelColor = Color.Blue}
