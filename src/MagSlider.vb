@@ -614,7 +614,7 @@ Public Class MagSlider
                 Dim perCent As Single = (magLabels(newLens - 1).rect.Y - Y - upperSnap) / (space - upperSnap - lowerSnap)
                 ' The Single is rounded to a whole number before the integer division, so zoom
                 ' moves in steps of 10 starting at 110.
-                tmpZoom = CInt(110 + (perCent * (magZoom(newLens - 1) - 110)) \ 10 * 10)
+                tmpZoom = CInt(110 + ((perCent * (magZoom(newLens - 1) - 110)) \ 10) * 10)
                 ' Caps the zoom at the maximum for the lens, because the button can sit above the
                 ' top of the gap.
                 If tmpZoom > magZoom(newLens - 1) Then tmpZoom = magZoom(newLens - 1)
