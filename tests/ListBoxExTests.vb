@@ -1,3 +1,6 @@
+' Mono's Windows Forms is not made for controls on several threads at once.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class ListBoxExTests
     ' 120 is not a whole number of 16 pixel rows plus the border, so the list snaps its height
     ' when its window is made; 100 already fits, and nothing resizes or moves it.
