@@ -20,6 +20,14 @@ Public Class ListBoxExTests
                 Assert.Equal(Color.Lime.ToArgb, shot.GetPixel(130, 8).ToArgb)
                 Assert.Equal(Color.Blue.ToArgb, shot.GetPixel(130, 24).ToArgb)
             End Using
+
+            ' Refresh captures the parent's background again.
+            form.BackColor = Color.Yellow
+            list.Refresh()
+            Using shot As New Bitmap(list.Width, list.Height)
+                list.DrawToBitmap(shot, New Rectangle(Point.Empty, shot.Size))
+                Assert.Equal(Color.Yellow.ToArgb, shot.GetPixel(130, 8).ToArgb)
+            End Using
         End Using
     End Sub
 End Class
