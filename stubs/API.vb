@@ -7,7 +7,7 @@ Friend Enum TernaryRasterOperations
 End Enum
 
 Friend Class API
-    Private Shared drawn As New Collections.Generic.Dictionary(Of IntPtr, Tuple(Of Graphics, Bitmap))
+    Private Shared drawn As New Dictionary(Of IntPtr, Tuple(Of Graphics, Bitmap))
 
     Public Declare Function BitBlt Lib "gdi32" (ByVal hdcDest As IntPtr, ByVal nXDest As Integer, ByVal nYDest As Integer, _
         ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hdcSrc As IntPtr, ByVal nXSrc As Integer, _

@@ -15,8 +15,7 @@ Public Class ListBoxExTests
             form.Show()
             list.SelectedIndex = 1
             Application.DoEvents()
-            Using shot As New Bitmap(list.Width, list.Height)
-                list.DrawToBitmap(shot, New Rectangle(Point.Empty, shot.Size))
+            Using shot As Bitmap = Painted(list)
                 Assert.Equal(Color.Lime.ToArgb, shot.GetPixel(130, 8).ToArgb)
                 Assert.Equal(Color.Blue.ToArgb, shot.GetPixel(130, 24).ToArgb)
             End Using
@@ -24,10 +23,14 @@ Public Class ListBoxExTests
             ' Refresh captures the parent's background again.
             form.BackColor = Color.Yellow
             list.Refresh()
-            Using shot As New Bitmap(list.Width, list.Height)
-                list.DrawToBitmap(shot, New Rectangle(Point.Empty, shot.Size))
+            Using shot As Bitmap = Painted(list)
                 Assert.Equal(Color.Yellow.ToArgb, shot.GetPixel(130, 8).ToArgb)
             End Using
         End Using
     End Sub
+
+    Private Shared Function Painted(list As ListBoxEx) As Bitmap
+        Painted = New Bitmap(list.Width, list.Height)
+        list.DrawToBitmap(Painted, New Rectangle(Point.Empty, Painted.Size))
+    End Function
 End Class
