@@ -11,9 +11,9 @@ Public Class ExampleForm
         Text = "P3Controls example"
         ClientSize = New Size(350, 350)
         ' A background that is not plain, so that the list's rows show it.
-        Dim back As New Bitmap(350, 350)
-        Using g As Graphics = Graphics.FromImage(back), brush As New Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(350, 350), Color.LightSkyBlue, Color.Orange)
-            g.FillRectangle(brush, 0, 0, 350, 350)
+        Dim back As New Bitmap(ClientSize.Width, ClientSize.Height)
+        Using g As Graphics = Graphics.FromImage(back), brush As New Drawing2D.LinearGradientBrush(ClientRectangle, Color.LightSkyBlue, Color.Orange, 45.0F)
+            g.FillRectangle(brush, ClientRectangle)
         End Using
         BackgroundImage = back
         list.Items.AddRange(New Object() {"one", "two", "three", "four"})
