@@ -31,13 +31,17 @@ Public Class ListBoxEx
         If e.Index < 0 Then Exit Sub
 
         If Me.SelectedIndex.Equals(e.Index) Then
-            e.Graphics.FillRectangle(New SolidBrush(Me.m_SelColor), e.Bounds)
-            e.Graphics.DrawString(Me.Items.Item(e.Index).ToString, e.Font, New SolidBrush(m_SelFontColor), e.Bounds.Left, e.Bounds.Top)
+            Using back As New SolidBrush(Me.m_SelColor), fore As New SolidBrush(m_SelFontColor)
+                e.Graphics.FillRectangle(back, e.Bounds)
+                e.Graphics.DrawString(Me.Items.Item(e.Index).ToString, e.Font, fore, e.Bounds.Left, e.Bounds.Top)
+            End Using
         Else
             ' Unselected rows copy the same rectangle from memBmp, so the parent's background
             ' shows through behind the text.
             e.Graphics.DrawImage(Me.memBmp, e.Bounds, e.Bounds, GraphicsUnit.Pixel)
-            e.Graphics.DrawString(Me.Items.Item(e.Index).ToString, e.Font, New SolidBrush(Me.ForeColor), e.Bounds.Left, e.Bounds.Top)
+            Using fore As New SolidBrush(Me.ForeColor)
+                e.Graphics.DrawString(Me.Items.Item(e.Index).ToString, e.Font, fore, e.Bounds.Left, e.Bounds.Top)
+            End Using
         End If
     End Sub 'OnDrawItem
 
@@ -54,7 +58,7 @@ Public Class ListBoxEx
         Dim rec As New Rectangle
         rec.Y = 0
         rec.X = 0
-        rec.Height = MyBase.GetItemHeight(0)
+        rec.Height = MyBase.ItemHeight
         rec.Width = Me.Width
         Dim i As Integer = MyBase.TopIndex
         ' Draws items starting at TopIndex until one starts below the control's bottom edge.
@@ -68,7 +72,9 @@ Public Class ListBoxEx
 
     Private Sub GetBackground()
         '・メモリキャンバスを作成
-        Me.Visible = False
+        ' A list that is not shown is left as it is, so one the program hid stays hidden.
+        Dim shown As Boolean = Me.Visible
+        If shown Then Me.Visible = False
 
         Dim pt As New Point
         ' Converts the client origin to screen coordinates and then into the parent's client
@@ -77,6 +83,7 @@ Public Class ListBoxEx
         Dim rct As New Rectangle(pt, Me.ClientRectangle.Size)
         Dim rect As Rectangle = Me.Parent.RectangleToClient(rct)
 
+        If Me.memBmp Is Nothing = False Then Me.memBmp.Dispose()
         Me.memBmp = New Bitmap(rect.Width, rect.Height)
         Dim g As Graphics = Graphics.FromImage(Me.memBmp)
         Me.hdcmemBmp = g.GetHdc
@@ -87,10 +94,12 @@ Public Class ListBoxEx
         API.ReleaseDC(Me.Parent.Handle, dc)
         ' The HDC must be released before the bitmap is drawn through GDI+ again.
         g.ReleaseHdc(Me.hdcmemBmp)
-        Me.Visible = True
+        g.Dispose()
+        If shown Then Me.Visible = True
     End Sub 'GetBackground
 
     Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
         If Parent Is Nothing = False Then
             ' The parent is shown first so the capture reads its real pixels.
             Parent.Show()
@@ -99,6 +108,7 @@ Public Class ListBoxEx
     End Sub 'OnResize
 
     Protected Overrides Sub OnMove(ByVal e As EventArgs)
+        MyBase.OnMove(e)
         If Parent Is Nothing = False Then
             Parent.Show()
             Me.GetBackground()
@@ -109,6 +119,12 @@ Public Class ListBoxEx
         MyBase.OnHandleCreated(e)
         If Parent Is Nothing = False Then Me.GetBackground()
     End Sub 'OnHandleCreated
+
+    ' A list whose window was made before it had this parent captures the new parent here.
+    Protected Overrides Sub OnParentChanged(ByVal e As EventArgs)
+        MyBase.OnParentChanged(e)
+        If Parent Is Nothing = False And IsHandleCreated Then Me.GetBackground()
+    End Sub 'OnParentChanged
 
     Protected Overrides Sub OnBackgroundImageChanged(ByVal e As EventArgs)
         MyBase.OnBackgroundImageChanged(e)

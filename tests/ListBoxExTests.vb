@@ -26,6 +26,26 @@ Public Class ListBoxExTests
             Using shot As Bitmap = Painted(list)
                 Assert.Equal(Color.Yellow.ToArgb, shot.GetPixel(130, 8).ToArgb)
             End Using
+
+            ' Moved onto another parent in the same place, it shows that parent's background.
+            Dim panel As New Panel With {.BackColor = Color.Red, .Bounds = form.ClientRectangle}
+            form.Controls.Add(panel)
+            panel.Controls.Add(list)
+            Using shot As Bitmap = Painted(list)
+                Assert.Equal(Color.Red.ToArgb, shot.GetPixel(130, 8).ToArgb)
+            End Using
+
+            ' Resize is raised, and a list that the program hid stays hidden.
+            Dim resized As Boolean
+            AddHandler list.Resize, Sub() resized = True
+            list.Visible = False
+            list.Height += 16
+            Assert.True(resized)
+            Assert.False(list.Visible)
+
+            ' An empty list paints.
+            list.Items.Clear()
+            Painted(list).Dispose()
         End Using
     End Sub
 
