@@ -360,8 +360,14 @@ Public Class MagSlider
         Next
         ' The pen is centred on the rectangle, so the half-width offset keeps the whole stroke
         ' inside the control.
-        If m_BorderWidth > 0 Then G.DrawRectangle(New Pen(m_LabelColor, m_BorderWidth), _
-            New Rectangle(m_BorderWidth \ 2, m_BorderWidth \ 2, Width - m_BorderWidth, Height - m_BorderWidth))
+        If m_BorderWidth > 0 Then
+            Using borderPen As New Pen(m_LabelColor, m_BorderWidth)
+                G.DrawRectangle(borderPen, _
+                    New Rectangle(m_BorderWidth \ 2, m_BorderWidth \ 2, Width - m_BorderWidth, Height - m_BorderWidth))
+            End Using
+        End If
+        G.Dispose()
+        cB.Dispose()
 
         ' Labels and border live in the background image. Paint draws only the button on top, so
         ' moving the button needs only Invalidate.
@@ -460,12 +466,13 @@ Public Class MagSlider
     ''' HighlightColor. The current lens label is never touched here.
     ''' </summary>
     Private Sub HighlightLabel(ByVal i As Integer)
+        ' The current lens label counts as no label, so the one hovered before it is reset.
+        If i = CurrentLens Then i = 0
         If i = LastIndex Then Exit Sub
         Dim G As Graphics
         Dim cB As SolidBrush = New SolidBrush(Color.Empty)
         Dim index As Integer
         G = Graphics.FromImage(BackBMP)
-        If i = CurrentLens Then Exit Sub
         cB.Color = m_LabelColor
         For index = 1 To magLabels.Length
             If index <> CurrentLens Then
@@ -482,6 +489,8 @@ Public Class MagSlider
             Invalidate()
             LastIndex = i
         End If
+        G.Dispose()
+        cB.Dispose()
 
     End Sub
     Private Sub SetButton(ByVal lens As Integer, ByVal zoom As Integer)
@@ -528,6 +537,8 @@ Public Class MagSlider
                 magLabels(i - 1).rect.X, magLabels(i - 1).rect.Y)
             Invalidate()
         End If
+        G.Dispose()
+        cB.Dispose()
     End Sub
     Private Sub MagSlider_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
 
@@ -564,6 +575,8 @@ Public Class MagSlider
                 Dim perCent As Single = (magLabels(newLens - 1).rect.Y - (e.Y - MouseOffset.Y) - upperSnap) / (space - upperSnap - lowerSnap)
                 tmpZoom = CInt(110 + perCent * (magZoom(newLens - 1) - 110))
                 tmpZoom = 10 * (tmpZoom \ 10)
+                ' Capped at the lens's top zoom, as in MouseMove, for a press above the top of the gap.
+                If tmpZoom > magZoom(newLens - 1) Then tmpZoom = magZoom(newLens - 1)
                 ' While dragging over another lens no event is raised. The lens change is
                 ' committed on MouseUp.
                 If newLens = m_CurrentLens Then
@@ -601,6 +614,7 @@ Public Class MagSlider
                     If newLens = m_CurrentLens And tmpZoom <> 100 Then
                         tmpZoom = 100
                         RaiseEvent ChangeZoom(tmpZoom)
+                        m_CurrentZoom = tmpZoom
                     End If
                 End If
             Else

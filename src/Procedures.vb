@@ -16,8 +16,11 @@ Friend Module Procedures
         r1.X = Rect.Left
         p.AddArc(r1, 90, 90)
         p.CloseFigure()
-        G.FillPath(New SolidBrush(C), p)
-        G.DrawPath(New Pen(Color.Black, 1), p)
+        Using brush As New SolidBrush(C), pen As New Pen(Color.Black, 1)
+            G.FillPath(brush, p)
+            G.DrawPath(pen, p)
+        End Using
+        p.Dispose()
     End Sub
 
     ''' <summary>

@@ -92,7 +92,7 @@ Public Class MagSliderTests
     <Fact>
     Public Sub DraggingAboveTheCurrentLensRaisesZoomInTensUpToItsTopZoom()
         Using slider As New TestSlider
-            slider.SetZoomSteps(200, 1500, 300)
+            slider.SetZoomSteps(200, 1500, 300, 200, 200)
             Dim label1 As Integer = slider.LabelCentre(1)
             ' The last pointer place below lens 2's snap zone.
             Dim gapTop As Integer = slider.magLabels(1).rect.Bottom + 5
@@ -109,6 +109,12 @@ Public Class MagSliderTests
             ' Back into the label's snap zone.
             slider.Drag(gapTop, label1)
             Assert.Equal(100, slider.Zooms.Last)
+            Assert.Equal(100, slider.CurZoom)
+            ' Out again: each step is raised again, from the first.
+            Dim raised As Integer = slider.Zooms.Count
+            slider.Drag(label1, gapTop)
+            Assert.Equal(110, slider.Zooms(raised))
+            slider.Drag(gapTop, label1)
             slider.Release(label1)
             Assert.Empty(slider.Lenses)
 
@@ -119,6 +125,11 @@ Public Class MagSliderTests
             slider.Press(label2)
             slider.Drag(label2, slider.magLabels(2).rect.Bottom + 5)
             Assert.DoesNotContain(slider.Zooms, Function(zoom) zoom > 100)
+
+            ' A press above the top lens's gap is capped at its top zoom too.
+            slider.CurLens(True) = 5
+            slider.Press(1)
+            Assert.Equal(200, slider.CurZoom)
         End Using
     End Sub
 
