@@ -47,7 +47,7 @@ Public Class MagSlider
     Friend m_BackGroundBitmap As Bitmap
     Friend BackBMP As Bitmap
 
-    Friend newLens As Integer = Nothing
+    Friend newLens As Integer
 
     ''' <summary>
     ''' Snap zones in pixels above and below each label.
@@ -61,7 +61,7 @@ Public Class MagSlider
     ''' <summary>
     ''' Zoom computed during a drag, also while over a lens that is not current.
     ''' </summary>
-    Dim tmpZoom As Integer = Nothing
+    Dim tmpZoom As Integer
 
     Public Sub New()
         MyBase.New()
@@ -310,7 +310,7 @@ Public Class MagSlider
         Dim cB As SolidBrush = New SolidBrush(Color.Empty)
         Dim index As Integer
         Dim newSize As SizeF
-        Dim CenterY As Single
+        Dim Ascent As Single
         If magLabels Is Nothing Then Exit Sub
         If m_BackGroundBitmap Is Nothing Then
             BackBMP = New Bitmap(Width, Height)
@@ -326,10 +326,10 @@ Public Class MagSlider
 
         ' These are the font ascent and descent in pixels. Their sum is the text height without
         ' line gap, and it is used for both button and label height.
-        CenterY = (m_LabelFont.GetHeight(G) * m_LabelFont.FontFamily.GetCellAscent(m_LabelFont.Style) / m_LabelFont.FontFamily.GetLineSpacing(m_LabelFont.Style))
-        Dim Bottom As Single = m_LabelFont.GetHeight(G) * m_LabelFont.FontFamily.GetCellDescent(m_LabelFont.Style) / m_LabelFont.FontFamily.GetLineSpacing(m_LabelFont.Style)
+        Ascent = (m_LabelFont.GetHeight(G) * m_LabelFont.FontFamily.GetCellAscent(m_LabelFont.Style) / m_LabelFont.FontFamily.GetLineSpacing(m_LabelFont.Style))
+        Dim Descent As Single = m_LabelFont.GetHeight(G) * m_LabelFont.FontFamily.GetCellDescent(m_LabelFont.Style) / m_LabelFont.FontFamily.GetLineSpacing(m_LabelFont.Style)
         If magButton.autosize Then
-            magButton.rect.Height = CenterY + Bottom
+            magButton.rect.Height = Ascent + Descent
             magButton.rect.Width = Width - 7
         End If
         magButton.rect.X = (Width - magButton.rect.Width) \ 2
@@ -351,10 +351,9 @@ Public Class MagSlider
                 ' Labels stack upward from the bottom, so lens 1 is lowest. Example: height 22 and
                 ' space 4 in a 136 control give Y 112 for lens 1 and 86 for lens 2.
                 .rect.Y = CInt((Height - 2 - (index * (newSize.Height + space) - space)))
-                .rect.Height = CenterY + Bottom
+                .rect.Height = Ascent + Descent
                 .rect.Width = CInt(newSize.Width)
-                .centerY = CInt(.rect.Y + .rect.Height \ 2)
-                If .centerY = 272 Then .centerY = 272
+                .centerY = .rect.Y + .rect.Height \ 2
                 G.DrawString(.txt, m_LabelFont, cB, .rect.X, .rect.Y)
             End With
         Next
@@ -508,7 +507,7 @@ Public Class MagSlider
             magButton.rect.Y = CInt(magLabels(lens - 1).centerY - magButton.rect.Height \ 2 - _
                 perCent * (space - upperSnap - lowerSnap) - upperSnap - magButton.rect.Height \ 2)
         Else
-            magButton.rect.Y = CInt(magLabels(lens - 1).centerY - magButton.rect.Height \ 2)
+            magButton.rect.Y = magLabels(lens - 1).centerY - magButton.rect.Height \ 2
         End If
         Invalidate()
     End Sub
@@ -608,7 +607,7 @@ Public Class MagSlider
                 ' The button snaps only on entering a zone, so the reposition and the zoom reset
                 ' happen once per entry.
                 If snap = False Then
-                    magButton.rect.Y = CInt(magLabels(index - 1).centerY - magButton.rect.Height \ 2)
+                    magButton.rect.Y = magLabels(index - 1).centerY - magButton.rect.Height \ 2
                     snap = True
                     newLens = index
                     If newLens = m_CurrentLens And tmpZoom <> 100 Then
@@ -659,7 +658,7 @@ Public Class MagSlider
                 HighlightLabel(newLens)
                 m_CurrentLens = newLens
                 RaiseEvent ChangeLens(m_CurrentLens)
-                magButton.rect.Y = CInt(magLabels(newLens - 1).centerY - magButton.rect.Height \ 2)
+                magButton.rect.Y = magLabels(newLens - 1).centerY - magButton.rect.Height \ 2
                 If m_CurrentZoom <> 100 Then
                     m_CurrentZoom = 100
                 End If
