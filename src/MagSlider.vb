@@ -110,11 +110,7 @@ Public Class MagSlider
     <DefaultValue(GetType(Image), Nothing)> _
         Public Property ButtonBitmap() As Image
         Get
-            If Not m_ButtonBitmap0 Is Nothing Then
-                Return m_ButtonBitmap0
-            Else
-                Return Nothing
-            End If
+            Return m_ButtonBitmap0
         End Get
         Set(ByVal Value As Image)
             If Not Value Is Nothing Then
@@ -135,11 +131,7 @@ Public Class MagSlider
     <DefaultValue(GetType(Image), Nothing)> _
         Public Property BackgroundBitmap() As Image
         Get
-            If Not m_BackGroundBitmap Is Nothing Then
-                Return m_BackGroundBitmap
-            Else
-                Return Nothing
-            End If
+            Return m_BackGroundBitmap
         End Get
         Set(ByVal Value As Image)
             Dim G As Graphics
@@ -182,11 +174,7 @@ Public Class MagSlider
             ' Raises IsInUse on every set, even when unchanged. The control itself only ever sets
             ' it to True.
             m_InUse = Value
-            If m_InUse Then
-                RaiseEvent IsInUse(True)
-            Else
-                RaiseEvent IsInUse(False)
-            End If
+            RaiseEvent IsInUse(m_InUse)
         End Set
     End Property
     Public Property HighlightColor() As Color
