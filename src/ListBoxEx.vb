@@ -76,10 +76,9 @@ Public Class ListBoxEx
         Dim shown As Boolean = Me.Visible
         If shown Then Me.Visible = False
 
-        Dim pt As New Point
         ' Converts the client origin to screen coordinates and then into the parent's client
         ' coordinates, which is where BitBlt reads from the parent's DC.
-        pt = Me.PointToScreen(Me.ClientRectangle.Location)
+        Dim pt As Point = Me.PointToScreen(Me.ClientRectangle.Location)
         Dim rct As New Rectangle(pt, Me.ClientRectangle.Size)
         Dim rect As Rectangle = Me.Parent.RectangleToClient(rct)
 
@@ -90,7 +89,7 @@ Public Class ListBoxEx
 
         Dim dc As IntPtr = API.GetDC(Me.Parent.Handle)
         API.BitBlt(Me.hdcmemBmp, 0, 0, rect.Width, rect.Height, dc, rect.X, rect.Y, _
-                CInt(TernaryRasterOperations.SRCCOPY))
+                TernaryRasterOperations.SRCCOPY)
         API.ReleaseDC(Me.Parent.Handle, dc)
         ' The HDC must be released before the bitmap is drawn through GDI+ again.
         g.ReleaseHdc(Me.hdcmemBmp)
@@ -137,11 +136,7 @@ Public Class ListBoxEx
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As Message)
-        ''Setup WM constants enum
-        Dim myMessage As WM
-        myMessage = CType(m.Msg, WM)
-
-        Select Case myMessage
+        Select Case CType(m.Msg, WM)
             Case WM.VSCROLL, WM.KEYDOWN, WM.KEYUP, WM.LBUTTONDOWN, WM.LBUTTONUP
                 ' These messages can change which item is selected or which item is shown first,
                 ' so the whole client area is repainted.
